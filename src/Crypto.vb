@@ -292,7 +292,7 @@ Public Class Crypto
         Dim sData As String = ""
         Dim i As Integer
         For i = 1 To Len(asExported) - 1 Step 2
-            sData = sData & Chr$(CInt("&H" & Mid$(asExported, i, 2)))
+            sData = sData & Chr(CInt("&H" & Mid$(asExported, i, 2)))
         Next
         Return sData
     End Function

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Shared fields for the whole process with no locking. Any caller may change them at any time.
 ''' </summary>
-Module General
+Public Module General
     Public PORT_NUM As Integer
     Public HOSTNAME As String
     Public EMPLOYEENAME As String

@@ -5,7 +5,7 @@ Public Class IOTool
     ''' </summary>
     Public Function AppliPath(ByVal MyFilename As String) As String
         Dim MyCodeBase As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
-        Dim MyAppliPath As String = System.IO.Path.GetDirectoryName(MyCodeBase)
+        Dim MyAppliPath As String = System.IO.Path.GetDirectoryName(New Uri(MyCodeBase).LocalPath)
         Dim MyFullFilename As String = System.IO.Path.Combine(MyAppliPath, MyFilename)
         Return MyFullFilename
     End Function

@@ -30,3 +30,20 @@ Public Class SettingDefaults
        {SettingKeys.MaxTable, "20"}, _
        {SettingKeys.CryptPassphrase, "<PASSPHRASE>"}}
 End Class
+
+''' <summary>
+''' Holds the key/text pairs it is given; GetString gives the text stored under a key.
+''' </summary>
+Public Class Settings
+    Private _values As New Dictionary(Of String, String)
+
+    Public Sub New(ByVal values(,) As String)
+        For i As Integer = 0 To values.GetUpperBound(0)
+            _values(values(i, 0)) = values(i, 1)
+        Next
+    End Sub
+
+    Public Function GetString(ByVal key As String) As String
+        Return _values(key)
+    End Function
+End Class

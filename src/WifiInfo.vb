@@ -103,7 +103,7 @@ Public Class WifiInfo
     ''' has no subkeys, this throws; both callers catch that inside their Try blocks.
     ''' </summary>
     Private Function getKey() As String
-        Dim RegistryKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine
+        Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
         Dim nam() As String = RegistryKey.OpenSubKey("System\CurrentControlSet\Control\Power\State\Suspend").GetSubKeyNames()
         getKey = nam.GetValue(0).ToString
     End Function

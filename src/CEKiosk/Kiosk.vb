@@ -80,6 +80,7 @@ Public Class Kiosk
     ''' A class, not a structure, so SipGetInfo receives a reference and can fill the fields. Its
     ''' layout is 6 Integers plus 2 RECTs, 48 bytes.
     ''' </summary>
+    <StructLayout(LayoutKind.Sequential)> _
     Private Class SIPINFO
 
         Public cbSize As Integer
