@@ -1,7 +1,7 @@
 ' Helpers for the tests that reach the device through the coredll stand-in or show message boxes.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-Module Device
+Module Helpers
     ''' <summary>Runs action with the stand-in's lines going to a fresh file, and gives those lines.</summary>
     Function DeviceLines(ByVal action As Action) As String()
         Dim log As String = Path.GetTempFileName()
