@@ -37,17 +37,19 @@ Public Module OrderServer
             While count > 0
                 received.Write(buffer, 0, count)
                 Dim text As String = Encoding.UTF8.GetString(received.ToArray())
+                Dim start As Integer = 0
                 Dim ends As Integer = text.IndexOf(Terminator)
                 While ends >= 0
-                    Dim message As String = text.Substring(0, ends)
+                    Dim message As String = text.Substring(start, ends - start)
                     Console.WriteLine(message)
                     Dim reply() As Byte = Encoding.UTF8.GetBytes(message & Terminator)
                     stream.Write(reply, 0, reply.Length)
-                    text = text.Substring(ends + Terminator.Length)
-                    ends = text.IndexOf(Terminator)
+                    start = ends + Terminator.Length
+                    ends = text.IndexOf(Terminator, start)
                 End While
+                ' Keeps the bytes after the last terminator as they came, a character cut in two included.
+                Dim rest() As Byte = received.ToArray().Skip(Encoding.UTF8.GetByteCount(text.Substring(0, start))).ToArray()
                 received.SetLength(0)
-                Dim rest() As Byte = Encoding.UTF8.GetBytes(text)
                 received.Write(rest, 0, rest.Length)
                 count = stream.Read(buffer, 0, buffer.Length)
             End While
