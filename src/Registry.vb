@@ -12,8 +12,8 @@ Public Class Registry
     End Sub
 
     ''' <summary>
-    ''' Returns the value decoded as UTF-16, or an empty string when the value is missing or empty,
-    ''' or when any step throws.
+    ''' Returns the value decoded as UTF-16 without its terminating null characters, or an empty
+    ''' string when the value is missing or empty, or when any step throws.
     ''' </summary>
     Public Shared Function GetString(ByVal rootKey As RootKey, ByVal keyName As String, ByVal valueName As String) As String
         Dim value As String = [Global].ConstValues.EmptyString
@@ -21,7 +21,7 @@ Public Class Registry
         Try
             Dim data As Byte() = GetValue(rootKey, keyName, valueName)
             If Not data Is Nothing Then
-                value = System.Text.Encoding.Unicode.GetString(data, 0, data.Length)
+                value = System.Text.Encoding.Unicode.GetString(data, 0, data.Length).TrimEnd(ChrW(0))
             End If
         Catch
         End Try

@@ -98,7 +98,8 @@ Public Class UserConnection
                                 ProcessSocketCommand()
                             End If
                         Else
-                            Reading = False
+                            Close()
+                            Connected = False
                         End If
                     Catch ex As Exception
                         RaiseEvent UserConnError(Me,
@@ -166,6 +167,8 @@ Public Class UserConnection
                 Monitor.Exit(NetworkStream)
             End Try
         Catch ex As Exception
+            Connected = False
+            RaiseEvent UserConnError(Me, My.Resources.ErrConnError)
         End Try
     End Sub
 

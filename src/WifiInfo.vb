@@ -47,9 +47,7 @@ Public Class WifiInfo
             Return n_AccessPoints
         End Get
         Set(value As List(Of String))
-            For Each s As String In value
-                n_AccessPoints = value
-            Next
+            n_AccessPoints = value
         End Set
     End Property
 
@@ -104,7 +102,9 @@ Public Class WifiInfo
     ''' </summary>
     Private Function getKey() As String
         Dim RegistryKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
-        Dim nam() As String = RegistryKey.OpenSubKey("System\CurrentControlSet\Control\Power\State\Suspend").GetSubKeyNames()
+        Dim Suspend As Microsoft.Win32.RegistryKey = RegistryKey.OpenSubKey("System\CurrentControlSet\Control\Power\State\Suspend")
+        Dim nam() As String = Suspend.GetSubKeyNames()
+        Suspend.Close()
         getKey = nam.GetValue(0).ToString
     End Function
 
@@ -158,9 +158,9 @@ Public Class WifiInfo
             count = adapters.Count
         End If
 
-        ' The adapter field keeps the first result. Once it is set, later calls return it whatever
-        ' index is passed.
-        If adapter Is Nothing AndAlso index < count Then
+        ' The adapter at index, or Nothing when index is past the last adapter.
+        adapter = Nothing
+        If index < count Then
             adapter = adapters(index)
         End If
 

@@ -126,10 +126,6 @@ Public Class XMLCreator
 
 
             If node1.QtyNode Then
-                ' This is set for any quantity node, even one with a count of zero, and is never
-                ' reset here.
-                Ready4Send = True
-
                 ' Non-numeric text makes CInt throw, so that node is skipped. Zero and negative
                 ' counts add no Order.
                 If CInt(node1.Text) > 0 Then
@@ -137,10 +133,6 @@ Public Class XMLCreator
                     ' article number, plus its notitie. The grandparent's Text is the group.
                     Dim MenuParent As InheritTreeNode = CType(Node.Parent, InheritTreeNode)
                     Dim XMLOrderElement As XmlElement = xmlDoc.CreateElement("Order")
-                    ' PrependChild puts later orders first, so the Orders end up in reverse tree
-                    ' order. The Order is attached before its children are built, so an exception
-                    ' further down leaves an empty Order behind.
-                    xmlDoc.DocumentElement.PrependChild(XMLOrderElement)
                     Dim XMLTableElement As XmlElement = xmlDoc.CreateElement("Tafel")
                     Dim XMLKlantElement As XmlElement = xmlDoc.CreateElement("klant")
                     Dim XMLEmployeeElement As XmlElement = xmlDoc.CreateElement("Waiter")
@@ -164,6 +156,12 @@ Public Class XMLCreator
                     Dim DatumTextNode As XmlText = xmlDoc.CreateTextNode(Format(Now, "g"))
                     Dim VatTextNode As XmlText = xmlDoc.CreateTextNode("")
                     Dim NotityTextNode As XmlText = xmlDoc.CreateTextNode(MenuParent.notitie)
+                    ' PrependChild puts later orders first, so the Orders end up in reverse tree
+                    ' order. The Order is attached only once all its texts are read, so an
+                    ' exception above adds no Order. Ready4Send is set only when an Order is added,
+                    ' and is never reset here.
+                    xmlDoc.DocumentElement.PrependChild(XMLOrderElement)
+                    Ready4Send = True
 
                     ' The child elements always come in this fixed order.
                     XMLOrderElement.AppendChild(XMLTableElement)

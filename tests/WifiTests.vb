@@ -10,6 +10,7 @@ Public Class WifiTests
         Assert.Contains("Assoc.AP: Terrace" & vbLf & "     Mode: Infrastructure" & vbLf & "     Rates: 1 2 5.5 11 " & vbLf, info)
         Assert.DoesNotContain("Adapter PCI\NE20001", info)
         Assert.Equal("TIACXWLN1", wifi.getAdapter(1).Name)
+        Assert.Equal("PCI\NE20001", wifi.getAdapter(0).Name)
     End Sub
 
     <Fact>

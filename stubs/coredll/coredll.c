@@ -202,7 +202,8 @@ static void unescape(char *s)
     *out = 0;
 }
 
-/* Ints come back as four little-endian bytes (REG_DWORD), other values as UTF-16LE text (REG_SZ). */
+/* Ints come back as four little-endian bytes (REG_DWORD), other values as UTF-16LE text with its
+ * terminating null character, as the device stores a REG_SZ. */
 int RegQueryValueEx(int key, const char *name, int reserved, int *type, unsigned char *data, int *size)
 {
     char file[4200], *xml, *p, *end, *text = NULL, *kind = NULL;
@@ -249,10 +250,11 @@ int RegQueryValueEx(int key, const char *name, int reserved, int *type, unsigned
     } else {
         iconv_t cd = iconv_open("UTF-16LE", "UTF-8");
         char *in = text, *out = (char *)value;
-        size_t inleft = strlen(text), outleft = sizeof value;
+        size_t inleft = strlen(text), outleft = sizeof value - 2;
         iconv(cd, &in, &inleft, &out, &outleft);
         iconv_close(cd);
         len = (int)(sizeof value - outleft);
+        value[len - 2] = value[len - 1] = 0;
     }
     free(xml);
     if (type)
