@@ -12,7 +12,7 @@ Imports Microsoft.Win32
 Public Class WifiInfo
 
     <DllImport("coredll", EntryPoint:="DevicePowerNotify")>
-    Private Shared Function DevicePowerNotify(ByVal name As String, ByVal state As PowerState, ByVal flags_Renamed As Integer) As Integer
+    Private Shared Function DevicePowerNotify(ByVal name As String, ByVal state As PowerState, ByVal flags As Integer) As Integer
     End Function
 
     <DllImport("coredll", EntryPoint:="SetDevicePower")>

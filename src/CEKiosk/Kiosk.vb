@@ -33,7 +33,7 @@ Public Class Kiosk
     End Function
 
     <DllImport("coredll.dll")> _
-    Private Shared Function EnableWindow(ByVal hwnd_Renamed As IntPtr, ByVal enabled As Boolean) As Boolean
+    Private Shared Function EnableWindow(ByVal hwnd As IntPtr, ByVal enabled As Boolean) As Boolean
     End Function
 
     <DllImport("coredll.dll")> _
