@@ -41,7 +41,7 @@ Public Class CFSound
     ''' </summary>
     Public Sub New(ByVal stream As System.IO.Stream)
         ReDim m_soundBytes(CInt(stream.Length))
-        stream.Read(m_soundBytes, 0, Fix(CInt(stream.Length)))
+        stream.Read(m_soundBytes, 0, CInt(stream.Length))
     End Sub
 
 
@@ -49,10 +49,10 @@ Public Class CFSound
     Public Sub Play()
         If Not m_fileName Is Nothing Then
             ' Returns at once. Combined flags are 1 Or &H20000 = &H20001.
-            WCE_PlaySound(m_fileName, IntPtr.Zero, Fix(Flags.SND_ASYNC Or Flags.SND_FILENAME))
+            WCE_PlaySound(m_fileName, IntPtr.Zero, Flags.SND_ASYNC Or Flags.SND_FILENAME)
         Else
             ' SND_MEMORY makes PlaySound treat the array as a complete WAV image, not a name.
-            WCE_PlaySoundBytes(m_soundBytes, IntPtr.Zero, Fix(Flags.SND_ASYNC Or Flags.SND_MEMORY))
+            WCE_PlaySoundBytes(m_soundBytes, IntPtr.Zero, Flags.SND_ASYNC Or Flags.SND_MEMORY)
         End If
     End Sub
 
@@ -61,9 +61,9 @@ Public Class CFSound
         If Not m_fileName Is Nothing Then
             ' SND_SYNC is 0, so only the source flag is set and the caller blocks until playback
             ' ends.
-            WCE_PlaySound(m_fileName, IntPtr.Zero, Fix(Flags.SND_SYNC Or Flags.SND_FILENAME))
+            WCE_PlaySound(m_fileName, IntPtr.Zero, Flags.SND_SYNC Or Flags.SND_FILENAME)
         Else
-            WCE_PlaySoundBytes(m_soundBytes, IntPtr.Zero, Fix(Flags.SND_SYNC Or Flags.SND_MEMORY))
+            WCE_PlaySoundBytes(m_soundBytes, IntPtr.Zero, Flags.SND_SYNC Or Flags.SND_MEMORY)
         End If
     End Sub
 

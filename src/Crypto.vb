@@ -222,15 +222,11 @@ Public Class Crypto
         Dim I As Integer
         Dim K As Integer
         Dim strOK As New System.Text.StringBuilder
-        Dim strKey As String
-        Dim strNK As String
         For I = 1 To v_strKey.Length
             K = v_strKey.Length - I + 1
             strOK.Append(Mid(v_strKey, K, 1))
         Next I
-        strNK = strOK.ToString
-        strKey = strOK.ToString
-        Return strKey
+        Return strOK.ToString
     End Function
 
 
@@ -311,9 +307,9 @@ Public Class Crypto
 
     Public Shared Function ConvertFromHexString(ByVal hexString As String) As Byte()
         Dim hexStrings() As String = hexString.Split(" ".ToCharArray())
-        Dim data() As Byte = New [Byte](hexStrings.Length - 1) {}
+        Dim data() As Byte = New Byte(hexStrings.Length - 1) {}
 
-        For i As Integer = 0 To hexStrings.Length - 1 Step 1
+        For i As Integer = 0 To hexStrings.Length - 1
             data(i) = Byte.Parse(hexStrings(i), Globalization.NumberStyles.AllowHexSpecifier)
         Next
 

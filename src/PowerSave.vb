@@ -20,7 +20,7 @@ Public Class PowerSave
     Public Sub Release()
         'handle = 0x00 : The state before setPowerRequirement is not stored
         If ((handle.ToInt32) <> 0) Then
-            Dim ret As Integer = ReleasePowerRequirement(handle)
+            ReleasePowerRequirement(handle)
             handle = IntPtr.Zero
         End If
     End Sub

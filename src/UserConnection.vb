@@ -58,7 +58,7 @@ Public Class UserConnection
                 Case 10040
                     MsgBox(My.Resources.ErrServerErr1, MsgBoxStyle.Exclamation)
                 Case 10060
-                    MsgBox(My.Resources.InfServer & CStr([Global].Settings.GetString("IpAddress")) & " on port: " & CStr([Global].Settings.GetString("PortNumber")) & " unreachable!", MsgBoxStyle.Exclamation)
+                    MsgBox(My.Resources.InfServer & [Global].Settings.GetString("IpAddress") & " on port: " & [Global].Settings.GetString("PortNumber") & " unreachable!", MsgBoxStyle.Exclamation)
                 Case 10061
                     MsgBox(My.Resources.ErrServerErr2, MsgBoxStyle.Exclamation)
                 Case 11001
