@@ -55,15 +55,15 @@ Public Class UserConnection
             Connected = True
         Catch ex As SocketException
             Select Case ex.ErrorCode
-                Case 10040
+                Case SocketError.MessageSize
                     MsgBox(My.Resources.ErrServerErr1, MsgBoxStyle.Exclamation)
-                Case 10060
-                    MsgBox(My.Resources.InfServer & [Global].Settings.GetString("IpAddress") & " on port: " & [Global].Settings.GetString("PortNumber") & " unreachable!", MsgBoxStyle.Exclamation)
-                Case 10061
+                Case SocketError.TimedOut
+                    MsgBox(My.Resources.InfServer & [Global].Settings.GetString(SettingKeys.IpAddress) & " on port: " & [Global].Settings.GetString(SettingKeys.PortNumber) & " unreachable!", MsgBoxStyle.Exclamation)
+                Case SocketError.ConnectionRefused
                     MsgBox(My.Resources.ErrServerErr2, MsgBoxStyle.Exclamation)
-                Case 11001
+                Case SocketError.HostNotFound
                     MsgBox(My.Resources.ErrServerErr3, MsgBoxStyle.Exclamation)
-                Case 10065
+                Case SocketError.HostUnreachable
                     MsgBox(My.Resources.ErrServerErr4, MsgBoxStyle.Exclamation)
                 Case Else
                     MsgBox(My.Resources.ErrServerErr5 & ex.ErrorCode)
@@ -125,7 +125,7 @@ Public Class UserConnection
             Try
 
                 If MainClient.GetStream.CanWrite = True Then
-                    Dim SendBytes() As Byte = Encoding.UTF8.GetBytes(Data & "<data_end>")
+                    Dim SendBytes() As Byte = Encoding.UTF8.GetBytes(Data & Terminator)
                     MainClient.GetStream.BeginWrite(SendBytes, 0, SendBytes.Length, AddressOf MyStreamWriterCallBack, Nothing)
                 End If
             Finally
@@ -144,7 +144,7 @@ Public Class UserConnection
             Monitor.Enter(NetworkStream)
             Try
                 If MainClient.GetStream.CanWrite = True Then
-                    Dim SendBytes() As Byte = Encoding.UTF8.GetBytes(Data & "<data_end>")
+                    Dim SendBytes() As Byte = Encoding.UTF8.GetBytes(Data & Terminator)
                     MainClient.GetStream.BeginWrite(SendBytes, 0, SendBytes.Length, AddressOf MyStreamWriterCallBack, Nothing)
                 End If
             Finally

@@ -183,9 +183,8 @@ Public Class Kiosk
         Dim sipInfo As New SIPINFO()
         SipGetInfo(sipInfo)
 
-        ' Bit 1 is SIPF_ON, so the click shows the panel when it is off and hides it when it is
-        ' on.
-        ShowSIP((sipInfo.fdwFlags And 1) <> 1)
+        ' The click shows the panel when it is off and hides it when it is on.
+        ShowSIP((sipInfo.fdwFlags And SIPF_ON) <> SIPF_ON)
 
     End Sub
 
