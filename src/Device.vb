@@ -2,14 +2,14 @@ Imports Microsoft.Win32.Registry
 
 Public Class Device
 
-    Private regVersion As Microsoft.Win32.RegistryKey
-    Private keyName As String = "ControlPanel\\Backlight"
+    Private backlightKey As Microsoft.Win32.RegistryKey
+    Private keyName As String = "ControlPanel\Backlight"
 
     Public Sub SetBatteryTimeOut()
         Try
-            regVersion = CurrentUser.OpenSubKey(keyName, True)
-            regVersion.SetValue("BatteryTimeout", 900)
-            regVersion.Close()
+            backlightKey = CurrentUser.OpenSubKey(keyName, True)
+            backlightKey.SetValue("BatteryTimeout", 900)
+            backlightKey.Close()
         Catch ex As Exception
 
         End Try

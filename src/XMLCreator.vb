@@ -155,7 +155,7 @@ Public Class XMLCreator
                     ' "g" is the short general date and time in the device's current culture.
                     Dim DatumTextNode As XmlText = xmlDoc.CreateTextNode(Format(Now, "g"))
                     Dim VatTextNode As XmlText = xmlDoc.CreateTextNode("")
-                    Dim NotityTextNode As XmlText = xmlDoc.CreateTextNode(MenuParent.notitie)
+                    Dim NotitieTextNode As XmlText = xmlDoc.CreateTextNode(MenuParent.notitie)
                     ' PrependChild puts later orders first, so the Orders end up in reverse tree
                     ' order. The Order is attached only once all its texts are read, so an
                     ' exception above adds no Order. Ready4Send is set only when an Order is added,
@@ -187,7 +187,7 @@ Public Class XMLCreator
                     XMLPRICEElement.AppendChild(PriceTextNode)
                     XMLDATUMElement.AppendChild(DatumTextNode)
                     XMLVATElement.AppendChild(VatTextNode)
-                    XMLNotitieElement.AppendChild(NotityTextNode)
+                    XMLNotitieElement.AppendChild(NotitieTextNode)
                 End If
             End If
         Catch ex As Exception
