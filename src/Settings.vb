@@ -1,8 +1,3 @@
-Imports System.Security.Cryptography
-Imports System.IntPtr
-Imports System.Object
-
-
 ''' <summary>
 ''' Lookups use the string values, so CryptPassphrase is stored under "Passphrase".
 ''' </summary>
