@@ -91,7 +91,7 @@ Public Class Crypto
     End Sub
 
 
-    ' Encrypt byte[] data using public key.
+    ' Encrypt data with the RC2 key derived from the passphrase.
     ' Return encrypted data.
     Public Shared Function Encrypt(ByVal passphrase As String, ByVal data() As Byte) As Byte()
         Dim encrypted() As Byte = Nothing
@@ -139,7 +139,7 @@ Public Class Crypto
         Return encrypted
     End Function
 
-    ' Decrypt data using public key.
+    ' Decrypt data with the RC2 key derived from the passphrase.
     ' Return decrypted data.
     Public Shared Function Decrypt(ByVal passphrase As String, ByVal data() As Byte) As Byte()
         Dim encrypted() As Byte = data.Clone()

@@ -18,8 +18,8 @@ Public Class IOTool
         Try
             Return System.IO.Directory.GetCurrentDirectory()
         Catch
-            Dim NormalDotNetNetCodeBase As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
-            Dim MyAppliPath As New System.IO.FileInfo(NormalDotNetNetCodeBase)
+            Dim MyCodeBase As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
+            Dim MyAppliPath As New System.IO.FileInfo(MyCodeBase)
             Return MyAppliPath.DirectoryName
         End Try
     End Function
